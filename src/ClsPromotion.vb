@@ -272,7 +272,7 @@ Public Class ClsPromotion
                     objDB.sqlExecute("Delete From PromotionShopLink Where PriceGroupID=" & dtSubPromo.Rows(i)("SubPriceGroupID").ToString, objCnn)
                 Next
                 For i = 0 To dtSubPromo.Rows.Count - 1
-                    For x = 0 To SelColList.Items.Count - 1
+                    For x As Integer = 0 To SelColList.Items.Count - 1
                         objDB.sqlExecute("Insert Into PromotionShopLink (PriceGroupID,ShopID) values (" & dtSubPromo.Rows(i)("SubPriceGroupID").ToString + "," + ToId(CStr(SelColList.Items(x).Value)) + ")", objCnn)
                     Next
                 Next
@@ -446,7 +446,7 @@ Public Class ClsPromotion
         TempPromotion = objDB.List("Select * From PromotionShopLink where Pricegroupid=" & PriceGroupID, objCnn, dbTran)
         If TempPromotion.Rows.Count > 0 Then
             For i = 0 To tb.Rows.Count - 1
-                For x = 0 To TempPromotion.Rows.Count - 1
+                For x As Integer = 0 To TempPromotion.Rows.Count - 1
                     objDB.sqlExecute("Insert Into PromotionShopLink (PriceGroupID,ShopID) values (" & SubPriceGroupID.ToString & "," & TempPromotion.Rows(x)("ShopID").ToString & ")", objCnn, dbTran)
                 Next
             Next
