@@ -88,7 +88,7 @@ Public Class ClsPromotion
         Try
             Dim longDate As Date = Now.AddYears(0)
             Dim sqlStr As String = "Insert Into promotionpricegroup(PromotionPriceName"
-            If Not PriceFromDate = "" Then : sqlStr = sqlStr & ",PriceFromDate" : End If
+            sqlStr = sqlStr & ",PriceFromDate"
             If Not PriceToDate = "" Then : sqlStr = sqlStr & ",PriceToDate" : End If
             If Not PriceFromTime = "" Then : sqlStr = sqlStr & ",PriceFromTime" : End If
             If Not PriceToTime = "" Then : sqlStr = sqlStr & ",PriceToTime" : End If
