@@ -259,7 +259,7 @@ Public Class ClsPromotion
     End Function
 
     Public Shared Function GetShopList(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByVal PromotionID As Integer) As DataTable
-        Dim sqlStr As String = "Select pl.ProductlevelID,concat(pl.ProductlevelCode ,':', pl.ProductlevelName) As ProductlevelName From productlevel pl, promotionshoplink sl Where pl.ProductlevelID=sl.ShopID And pl.IsShop=1 And sl.PromotionID=" & PromotionID & " Order by pl.ProductlevelCode"
+        Dim sqlStr As String = "Select pl.ProductlevelID,concat(pl.ProductlevelCode ,':', pl.ProductlevelName) As ProductlevelName From productlevel pl, promotionshoplink sl Where pl.ProductlevelID=sl.ShopID And pl.IsShop=1 And sl.PriceGroupID=" & PromotionID & " Order by pl.ProductlevelCode"
         Return objDB.List(sqlStr, objCnn)
     End Function
 
@@ -733,7 +733,7 @@ Public Class ClsPromotion
     End Function
 
     Public Shared Function DiscountButton(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil) As DataTable
-        Dim sqlStr As String = "SELECT ID, CASE Type  WHEN 1 THEN 'Discount:'+ ButtonName  WHEN 2 THEN 'Discount:'+ ButtonName  WHEN 3 THEN 'Member: '+ MemberStaffCode  WHEN 4 THEN 'Staff: '+MemberStaffCode  WHEN 5 THEN 'Coupon: '+CouponTypeName  WHEN 6 THEN 'Voucher: '+CouponTypeName  END AS DiscountName FROM discountbutton WHERE deleted=0 ORDER BY ButtonOrder"
+        Dim sqlStr As String = "SELECT ID, CASE Type  WHEN 1 THEN CONCAT('Discount:', ButtonName)  WHEN 2 THEN CONCAT('Discount:', ButtonName)  WHEN 3 THEN CONCAT('Member: ', MemberStaffCode)  WHEN 4 THEN CONCAT('Staff: ',MemberStaffCode)  WHEN 5 THEN CONCAT('Coupon: ',CouponTypeName)  WHEN 6 THEN CONCAT('Voucher: ',CouponTypeName)  END AS DiscountName FROM discountbutton WHERE deleted=0 ORDER BY ButtonOrder"
         Return objDB.List(sqlStr, objCnn)
     End Function
 #End Region
@@ -741,12 +741,12 @@ Public Class ClsPromotion
 #Region "Search BarcodeInExcel, ProductSubclassCodeInExcel, ProductModelCodeInExcel, ProductCodeInExcel and ProductNameInExcel for report"
 
     Public Shared Function CreateTemptable(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil) As Boolean
-        objDB.sqlExecute("IF EXISTS(SELECT 1 FROM sys.objects WHERE OBJECT_ID = OBJECT_ID(N'temp_productbarcode') AND type = (N'U')) DROP TABLE temp_productbarcode", objCnn)
+        objDB.sqlExecute("DROP TABLE IF EXISTS temp_productbarcode", objCnn)
         objDB.sqlExecute("Create Table temp_productbarcode(TempCode nvarchar(50));", objCnn)
     End Function
 
     Public Shared Function CreateTemptableProductSubClass(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil) As Boolean
-        objDB.sqlExecute("IF EXISTS(SELECT 1 FROM sys.objects WHERE OBJECT_ID = OBJECT_ID(N'temp_productsubclass') AND type = (N'U')) DROP TABLE temp_productsubclass", objCnn)
+        objDB.sqlExecute("DROP TABLE IF EXISTS temp_productsubclass", objCnn)
         objDB.sqlExecute("Create Table temp_productsubclass(TempCode nvarchar(200),Activate Tinyint);", objCnn)
     End Function
 
