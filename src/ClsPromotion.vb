@@ -698,7 +698,7 @@ Public Class ClsPromotion
             End If
         ElseIf TypeID = 5 Then
             Dim tbchk As DataTable
-            tbchk = objDB.List("SELECT * From DiscountButton WHERE CouponHeader='" & Replace(ItemValue, "'", "''") & "'", objCnn)
+            tbchk = objDB.List("SELECT * From DiscountButton WHERE CouponTypeName='" & Replace(ItemValue, "'", "''") & "'", objCnn)
             If tbchk.Rows.Count = 0 Then
                 objDB.sqlExecute("INSERT INTO DiscountButton (ID,Type,CouponTypeName,CouponHeader,ButtonOrder,ButtonName) values (" & MaxID.ToString & "," & TypeID.ToString & ",'" & Replace(ItemValue, "'", "''") & "','" & Replace(ItemText, "'", "''") & "'," & MaxOrder.ToString & ",'" & ButtonName.Replace("'", "''") & "')", objCnn)
                 Return "Success"
@@ -707,7 +707,7 @@ Public Class ClsPromotion
             End If
         ElseIf TypeID = 6 Then
             Dim tbchk As DataTable
-            tbchk = objDB.List("SELECT * From DiscountButton WHERE CouponHeader='" & Replace(ItemValue, "'", "''") & "'", objCnn)
+            tbchk = objDB.List("SELECT * From DiscountButton WHERE CouponTypeName='" & Replace(ItemValue, "'", "''") & "'", objCnn)
             If tbchk.Rows.Count = 0 Then
                 objDB.sqlExecute("INSERT INTO DiscountButton (ID,Type,CouponTypeName,CouponHeader,ButtonOrder,ButtonName) values (" & MaxID.ToString & "," & TypeID.ToString & ",'" & Replace(ItemValue, "'", "''") & "','" & Replace(ItemText, "'", "''") & "'," & MaxOrder.ToString & ",'" & ButtonName.Replace("'", "''") & "')", objCnn)
                 Return "Success"
