@@ -2,7 +2,7 @@
 # Starts the project's own MariaDB on 127.0.0.1 and loads src/schema.sql. Running it twice does no harm.
 set -euo pipefail
 root=$(cd "$(dirname "$0")/.." && pwd)
-port=${CLSPROMOTIONS_DB_PORT:-3307}
+port=3307
 data=$root/.db
 sock=$data/mysqld.sock
 
