@@ -254,7 +254,7 @@ Public Class ClsPromotion
         If ShopTypeID > -1 Then
             sqlStr = sqlStr & " And ShopTypeID=" & ShopTypeID
         End If
-        sqlStr = sqlStr & " And ProductlevelID not in(" & ToIdList(ShopList) & ") Order By ProductlevelCode"
+        sqlStr = sqlStr & " And ProductlevelID not in(" & ToIdList("0," & ShopList) & ") Order By ProductlevelCode"
         Return objDB.List(sqlStr, objCnn)
     End Function
 

@@ -24,6 +24,7 @@ Public Class ShopAndLookupTests
         Assert.Equal("2,4", Col(Sql("SELECT ShopID FROM promotionshoplink WHERE PriceGroupID=@p0 ORDER BY ShopID", subId), "ShopID"))
         Assert.Equal("S5:Five", Col(ClsPromotion.GetShop(Cnn, DB, 1, "2,4"), "ProductlevelName"))
         Assert.Equal("S3:Three,S5:Five", Col(ClsPromotion.GetShop(Cnn, DB, -1, "2,4"), "ProductlevelName"))
+        Assert.Equal("S2:Two,S4:Four,S5:Five", Col(ClsPromotion.GetShop(Cnn, DB, 1, ""), "ProductlevelName"))
 
         Dim chosen, notChosen As DataTable
         Assert.Equal("Ok", ClsPromotion.PromoShopLink(Cnn, DB, notChosen, chosen, id, 1))
