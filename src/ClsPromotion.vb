@@ -485,6 +485,9 @@ Public Class ClsPromotion
 
         sqlStr = sqlStr & " Union "
         sqlStr = sqlStr & " Select *,concat(VoucherHeader,':',VoucherTypeName) As VHName,case Activated when 0 then 'กดเพื่ออนุญาต' When 1 then 'กดเพื่อไม่อนุญาต' End as Permission, case Activated when 0 then '1' When 1 then '0' End as ChangeActivateValue From Voucherdetail Where Deleted=0 And TypeID=" & TypeID & " And ExpireDate Is NULL"
+        If Activate = 1 Or Activate = 2 Then
+            sqlStr = sqlStr & " And Activated=" & (Activate - 1)
+        End If
 
         Return objDB.List(sqlStr, objCnn)
     End Function
@@ -503,6 +506,9 @@ Public Class ClsPromotion
 
         sqlStr = sqlStr & " Union "
         sqlStr = sqlStr & " Select *,concat(VoucherHeader,':',VoucherTypeName) As VHName,case Activated when 0 then 'กดเพื่ออนุญาต' When 1 then 'กดเพื่อไม่อนุญาต' End as Permission, case Activated when 0 then '1' When 1 then '0' End as ChangeActivateValue From Voucherdetail Where Deleted=0 And ReuseCoupon=2 And TypeID=" & TypeID & " And ExpireDate Is NULL"
+        If Activate = 1 Or Activate = 2 Then
+            sqlStr = sqlStr & " And Activated=" & (Activate - 1)
+        End If
 
         Return objDB.List(sqlStr, objCnn)
     End Function

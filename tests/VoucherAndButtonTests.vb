@@ -23,12 +23,13 @@ Public Class VoucherAndButtonTests
         ClsPromotion.InsertVoucher(Cnn, DB, "Expired", "E", 1, Day(-1), 7, 2, 1, 1, 4)
         ClsPromotion.InsertVoucher(Cnn, DB, "Inactive", "I", 1, Day(5), 7, 1, 0, 1, 4)
         ClsPromotion.InsertVoucher(Cnn, DB, "Active", "A", 1, Day(5), 7, 2, 1, 1, 4)
-        ClsPromotion.InsertVoucher(Cnn, DB, "Forever", "F", 1, "", 7, 1, 1, 1, 4)
+        ClsPromotion.InsertVoucher(Cnn, DB, "Forever", "F", 1, "", 7, 2, 1, 1, 4)
         Dim result As String = ""
         Assert.Equal("Expired,Forever", Col(ClsPromotion.GetVoucherCoupon(Cnn, DB, 1, 0, result), "VoucherTypeName"))
-        Assert.Equal("Inactive,Forever", Col(ClsPromotion.GetVoucherCoupon(Cnn, DB, 1, 1, result), "VoucherTypeName"))
+        Assert.Equal("Inactive", Col(ClsPromotion.GetVoucherCoupon(Cnn, DB, 1, 1, result), "VoucherTypeName"))
         Assert.Equal("Active,Forever", Col(ClsPromotion.GetVoucherCoupon(Cnn, DB, 1, 2, result), "VoucherTypeName"))
-        Assert.Equal("Active", Col(ClsPromotion.GetVoucherCouponLastReciept(Cnn, DB, 1, 2, result), "VoucherTypeName"))
+        Assert.Equal("Active,Forever", Col(ClsPromotion.GetVoucherCouponLastReciept(Cnn, DB, 1, 2, result), "VoucherTypeName"))
+        Assert.Empty(ClsPromotion.GetVoucherCouponLastReciept(Cnn, DB, 1, 1, result).Rows)
     End Sub
 
     <Fact>
