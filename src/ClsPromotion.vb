@@ -76,6 +76,7 @@ Public Class ClsPromotion
         Dim rValue As Boolean
         Dim sqlStr As String = "Update promotionpricegroup Set Activated=" & CheckActivated & ",UpDateDate=" & DbUtils.FormatDateTime(Now) & " Where PriceGroupID=" & PriceGroupID
         objDB.sqlExecute(sqlStr, objCnn)
+        rValue = True
         Return rValue
     End Function
 
@@ -184,6 +185,7 @@ Public Class ClsPromotion
         End If
         sqlStr = sqlStr & ",Activated=" & Activated & ",AllowOtherPromo=" & AllowOtherPromo & ",AllowOtherPromoSameLV=" & AllowOtherPromoSameLV & ",UpdateBy=" & StaffID & ",UpDateDate=" & DbUtils.FormatDateTime(Now) & " Where PriceGroupID=" & PriceGroupID
         objDB.sqlExecute(sqlStr, objCnn)
+        Return True
     End Function
 
     Public Shared Function UpdatePromotionPriceGroup(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByVal dbTrans As MySqlTransaction, _
