@@ -87,7 +87,7 @@ Public Class ClsPromotion
 
     Public Shared Function InsertPromotion(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByVal PromotionPriceName As String, ByVal PriceFromDate As String, ByVal PriceToDate As String, ByVal PriceFromTime As String, ByVal PriceToTime As String, ByVal WeeklyString As String, ByVal MonhtlyString As String, ByVal Activated As Integer, ByVal AllowOtherPromo As Integer, ByVal AllowOtherPromoSameLV As Integer, ByVal StaffID As Integer, ByVal AmountType As Integer) As Boolean
         Try
-            Dim longDate As Date = Now.AddYears(0)
+            Dim longDate As Date = Now
             Dim sqlStr As String = "Insert Into promotionpricegroup(PromotionPriceName"
             sqlStr = sqlStr & ",PriceFromDate"
             If Not PriceToDate = "" Then : sqlStr = sqlStr & ",PriceToDate" : End If
@@ -97,35 +97,33 @@ Public Class ClsPromotion
             If Not PriceFromDate = "" Then
                 Dim validFromDate() As String = PriceFromDate.Split("/")
                 Dim dtFromDate As New Date(validFromDate(2), validFromDate(1), validFromDate(0))
-                sqlStr = sqlStr & "," & DbUtils.FormatDate(dtFromDate) & ""
+                sqlStr = sqlStr & "," & DbUtils.FormatDate(dtFromDate)
             Else
-                sqlStr = sqlStr & "," & DbUtils.FormatDate(Now) & ""
+                sqlStr = sqlStr & "," & DbUtils.FormatDate(Now)
             End If
             If Not PriceToDate = "" Then
                 Dim validToDate() As String = PriceToDate.Split("/")
                 Dim dtToDate As New Date(validToDate(2), validToDate(1), validToDate(0))
-                sqlStr = sqlStr & "," & DbUtils.FormatDate(dtToDate) & ""
+                sqlStr = sqlStr & "," & DbUtils.FormatDate(dtToDate)
             End If
             If Not PriceFromTime = "" Then
                 Dim validFromTime() As String = PriceFromTime.Split(":")
                 Dim dtFromTime As New Date(longDate.Year, longDate.Month, 1, validFromTime(0), validFromTime(1), 0)
-                sqlStr = sqlStr & "," & DbUtils.FormatDateTime(dtFromTime) & ""
+                sqlStr = sqlStr & "," & DbUtils.FormatDateTime(dtFromTime)
             End If
 
             If Not PriceToTime = "" Then
                 Dim validToTime() As String = PriceToTime.Split(":")
                 Dim dtToTime As New Date(longDate.Year, longDate.Month, 1, validToTime(0), validToTime(1), 0)
-                sqlStr = sqlStr & "," & DbUtils.FormatDateTime(dtToTime) & ""
+                sqlStr = sqlStr & "," & DbUtils.FormatDateTime(dtToTime)
             End If
             If WeeklyString = "" Then
-                WeeklyString = "NULL"
-                sqlStr = sqlStr & "," & WeeklyString & ""
+                sqlStr = sqlStr & ",NULL"
             Else
                 sqlStr = sqlStr & ",'" & Replace(WeeklyString, "'", "''") & "'"
             End If
             If MonhtlyString = "" Then
-                MonhtlyString = "NULL"
-                sqlStr = sqlStr & "," & MonhtlyString & ""
+                sqlStr = sqlStr & ",NULL"
             Else
                 sqlStr = sqlStr & ",'" & Replace(MonhtlyString, "'", "''") & "'"
             End If
@@ -138,48 +136,43 @@ Public Class ClsPromotion
     End Function
 
     Public Shared Function UpdatePromotion(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByVal PriceGroupID As Integer, ByVal PromotionPriceName As String, ByVal PriceFromDate As String, ByVal PriceToDate As String, ByVal PriceFromTime As String, ByVal PriceToTime As String, ByVal WeeklyString As String, ByVal MonhtlyString As String, ByVal Activated As Integer, ByVal AllowOtherPromo As Integer, ByVal AllowOtherPromoSameLV As Integer, ByVal StaffID As Integer) As Boolean
-        Dim longDate As Date = Now.AddYears(0)
+        Dim longDate As Date = Now
         Dim sqlStr As String = "Update promotionpricegroup Set PromotionPriceName='" + PromotionPriceName.Replace("'", "''") + "'"
         If Not PriceFromDate = "" Then
             Dim validFromDate() As String = PriceFromDate.Split("/")
             Dim dtFromDate As New Date(validFromDate(2), validFromDate(1), validFromDate(0))
-            sqlStr = sqlStr & ",PriceFromDate=" & DbUtils.FormatDate(dtFromDate) & ""
+            sqlStr = sqlStr & ",PriceFromDate=" & DbUtils.FormatDate(dtFromDate)
         Else
-            sqlStr = sqlStr & ",PriceFromDate=" & DbUtils.FormatDate(Now) & ""
+            sqlStr = sqlStr & ",PriceFromDate=" & DbUtils.FormatDate(Now)
         End If
         If Not PriceToDate = "" Then
             Dim validToDate() As String = PriceToDate.Split("/")
             Dim dtToDate As New Date(validToDate(2), validToDate(1), validToDate(0))
-            sqlStr = sqlStr & ",PriceToDate=" & DbUtils.FormatDate(dtToDate) & ""
+            sqlStr = sqlStr & ",PriceToDate=" & DbUtils.FormatDate(dtToDate)
         Else
-            Dim LinkDate As String = "NULL"
-            sqlStr = sqlStr & ",PriceToDate=" & LinkDate
+            sqlStr = sqlStr & ",PriceToDate=NULL"
         End If
         If Not PriceFromTime = "" Then
             Dim validFromTime() As String = PriceFromTime.Split(":")
             Dim dtFromTime As New Date(longDate.Year, longDate.Month, 1, validFromTime(0), validFromTime(1), 0)
-            sqlStr = sqlStr & ",PriceFromTime=" & DbUtils.FormatDateTime(dtFromTime) & ""
+            sqlStr = sqlStr & ",PriceFromTime=" & DbUtils.FormatDateTime(dtFromTime)
         Else
-            Dim LinkTime As String = "NULL"
-            sqlStr = sqlStr & ",PriceFromTime=" & LinkTime
+            sqlStr = sqlStr & ",PriceFromTime=NULL"
         End If
         If Not PriceToTime = "" Then
             Dim validToTime() As String = PriceToTime.Split(":")
             Dim dtToTime As New Date(longDate.Year, longDate.Month, 1, validToTime(0), validToTime(1), 0)
-            sqlStr = sqlStr & ",PriceToTime=" & DbUtils.FormatDateTime(dtToTime) & ""
+            sqlStr = sqlStr & ",PriceToTime=" & DbUtils.FormatDateTime(dtToTime)
         Else
-            Dim LinkTime As String = "NULL"
-            sqlStr = sqlStr & ",PriceToTime=" & LinkTime
+            sqlStr = sqlStr & ",PriceToTime=NULL"
         End If
         If WeeklyString = "" Then
-            WeeklyString = "NULL"
-            sqlStr = sqlStr & ",WeeklyString=" & WeeklyString & ""
+            sqlStr = sqlStr & ",WeeklyString=NULL"
         Else
             sqlStr = sqlStr & ",WeeklyString='" & Replace(WeeklyString, "'", "''") & "'"
         End If
         If MonhtlyString = "" Then
-            MonhtlyString = "NULL"
-            sqlStr = sqlStr & ",MonthlyString=" & MonhtlyString & ""
+            sqlStr = sqlStr & ",MonthlyString=NULL"
         Else
             sqlStr = sqlStr & ",MonthlyString='" & Replace(MonhtlyString, "'", "''") & "'"
         End If
@@ -524,14 +517,13 @@ Public Class ClsPromotion
         Else
             NewID = tb.Rows(0).Item(0) + 1
         End If
-        Dim sqlStr As String = "INSERT INTO VoucherDetail(VoucherTypeID,VoucherTypeName,VoucherHeader,SoldVoucher,ExpireDate,InputBy,UpdateBy,InsertDate,UpdateDate,ReuseCoupon,Activated,TypeID,VoucherHeaderLength)VALUES(" & NewID & ",'" & VoucherTypeName.Replace("'", "''") & "','" & VoucherHeader.Replace("'", "''") & "'," & SoldVoucher & ""
+        Dim sqlStr As String = "INSERT INTO VoucherDetail(VoucherTypeID,VoucherTypeName,VoucherHeader,SoldVoucher,ExpireDate,InputBy,UpdateBy,InsertDate,UpdateDate,ReuseCoupon,Activated,TypeID,VoucherHeaderLength)VALUES(" & NewID & ",'" & VoucherTypeName.Replace("'", "''") & "','" & VoucherHeader.Replace("'", "''") & "'," & SoldVoucher
         If ExpireDate = "" Then
-            ExpireDate = "NULL"
-            sqlStr = sqlStr & "," & ExpireDate & ""
+            sqlStr = sqlStr & ",NULL"
         Else
             Dim validToDate() As String = ExpireDate.Split("/")
             Dim dtToDate As New Date(validToDate(2), validToDate(1), validToDate(0))
-            sqlStr = sqlStr & "," & DbUtils.FormatDate(dtToDate) & ""
+            sqlStr = sqlStr & "," & DbUtils.FormatDate(dtToDate)
         End If
         sqlStr = sqlStr & "," & StaffID & "," & StaffID & "," & DbUtils.FormatDateTime(Now) & "," & DbUtils.FormatDateTime(Now) & "," & ReuseCoupon & "," & Activated & "," & TypeID & "," & VoucherHeaderLength & ")"
         objDB.sqlExecute(sqlStr, objCnn)
@@ -546,16 +538,15 @@ Public Class ClsPromotion
     End Function
 
     Public Shared Function UpdateVoucher(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByVal VoucherTypeID As Integer, ByVal VoucherTypeName As String, ByVal VoucherHeader As String, ByVal SoldVoucher As Integer, ByVal ExpireDate As String, ByVal StaffID As Integer, ByVal ReuseCoupon As Integer, ByVal Activated As Integer, ByVal TypeID As Integer, ByVal VoucherHeaderLength As Integer) As Boolean
-        Dim sqlStr As String = "UPDATE VoucherDetail SET VoucherTypeName='" & VoucherTypeName.Replace("'", "''") & "',VoucherHeader='" & Replace(VoucherHeader, "'", "''") & "',SoldVoucher=" & SoldVoucher & ""
+        Dim sqlStr As String = "UPDATE VoucherDetail SET VoucherTypeName='" & VoucherTypeName.Replace("'", "''") & "',VoucherHeader='" & Replace(VoucherHeader, "'", "''") & "',SoldVoucher=" & SoldVoucher
         If ExpireDate = "" Then
-            ExpireDate = "NULL"
-            sqlStr = sqlStr & ",ExpireDate=" & ExpireDate & ""
+            sqlStr = sqlStr & ",ExpireDate=NULL"
         Else
             Dim validToDate() As String = ExpireDate.Split("/")
             Dim dtToDate As New Date(validToDate(2), validToDate(1), validToDate(0))
-            sqlStr = sqlStr & ",ExpireDate=" & DbUtils.FormatDate(dtToDate) & ""
+            sqlStr = sqlStr & ",ExpireDate=" & DbUtils.FormatDate(dtToDate)
         End If
-        sqlStr = sqlStr & ",UpdateBy=" & StaffID & ",UpdateDate=" & DbUtils.FormatDateTime(Now) & ",ReuseCoupon=" & ReuseCoupon & ",Activated=" & Activated & ",VoucherHeaderLength=" & VoucherHeaderLength & ""
+        sqlStr = sqlStr & ",UpdateBy=" & StaffID & ",UpdateDate=" & DbUtils.FormatDateTime(Now) & ",ReuseCoupon=" & ReuseCoupon & ",Activated=" & Activated & ",VoucherHeaderLength=" & VoucherHeaderLength
         sqlStr = sqlStr & " WHERE VoucherTypeID=" & VoucherTypeID
         objDB.sqlExecute(sqlStr, objCnn)
     End Function
