@@ -49,11 +49,11 @@ Public Class ClsPromotion
         Select Case Active
             Case -1
                 sqlStr = "Select *,case Activated when 0 then 'กดเพื่ออนุญาต' When 1 then 'กดเพื่อไม่อนุญาต' End as Active,case Activated when 0 then '1' When 1 then '0' End as ActivePermission From promotionpricegroup Where Deleted=0 And TypeID not in(7)"
-            Case (1)
+            Case 1
                 sqlStr = "Select *,case Activated when 0 then 'กดเพื่ออนุญาต' When 1 then 'กดเพื่อไม่อนุญาต' End as Active,case Activated when 0 then '1' When 1 then '0' End as ActivePermission From promotionpricegroup Where Deleted=0 And TypeID not in(7) And Activated=1" & checkstr
-            Case (2)
+            Case 2
                 sqlStr = "Select *,case Activated when 0 then 'กดเพื่ออนุญาต' When 1 then 'กดเพื่อไม่อนุญาต' End as Active,case Activated when 0 then '1' When 1 then '0' End as ActivePermission From promotionpricegroup Where Deleted=0 And TypeID not in(7) And Activated=0" & checkstr
-            Case (3)
+            Case 3
                 sqlStr = "Select *,case Activated when 0 then 'กดเพื่ออนุญาต' When 1 then 'กดเพื่อไม่อนุญาต' End as Active,case Activated when 0 then '1' When 1 then '0' End as ActivePermission From promotionpricegroup Where Deleted=0 And TypeID not in(7) and pricetodate <" & DbUtils.FormatDate(Now)
         End Select
         Return objDB.List(sqlStr, objCnn)
@@ -73,11 +73,9 @@ Public Class ClsPromotion
     End Function
 
     Public Shared Function ActivatePromotion(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByVal PriceGroupID As Integer, ByVal CheckActivated As Integer) As Boolean
-        Dim rValue As Boolean
         Dim sqlStr As String = "Update promotionpricegroup Set Activated=" & CheckActivated & ",UpDateDate=" & DbUtils.FormatDateTime(Now) & " Where PriceGroupID=" & PriceGroupID
         objDB.sqlExecute(sqlStr, objCnn)
-        rValue = True
-        Return rValue
+        Return True
     End Function
 
     Public Shared Function DeletePromotion(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByVal PriceGroupID As Integer) As Boolean
@@ -88,8 +86,7 @@ Public Class ClsPromotion
     Public Shared Function InsertPromotion(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByVal PromotionPriceName As String, ByVal PriceFromDate As String, ByVal PriceToDate As String, ByVal PriceFromTime As String, ByVal PriceToTime As String, ByVal WeeklyString As String, ByVal MonhtlyString As String, ByVal Activated As Integer, ByVal AllowOtherPromo As Integer, ByVal AllowOtherPromoSameLV As Integer, ByVal StaffID As Integer, ByVal AmountType As Integer) As Boolean
         Try
             Dim longDate As Date = Now
-            Dim sqlStr As String = "Insert Into promotionpricegroup(PromotionPriceName"
-            sqlStr = sqlStr & ",PriceFromDate"
+            Dim sqlStr As String = "Insert Into promotionpricegroup(PromotionPriceName,PriceFromDate"
             If Not PriceToDate = "" Then : sqlStr = sqlStr & ",PriceToDate" : End If
             If Not PriceFromTime = "" Then : sqlStr = sqlStr & ",PriceFromTime" : End If
             If Not PriceToTime = "" Then : sqlStr = sqlStr & ",PriceToTime" : End If
@@ -225,7 +222,7 @@ Public Class ClsPromotion
 
 #Region "PromotionShopLinks"
     Private Shared Function ToId(ByVal id As String) As String
-        Return Long.Parse(CStr(id).Trim(), System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture).ToString(System.Globalization.CultureInfo.InvariantCulture)
+        Return Long.Parse(id.Trim(), System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture).ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Private Shared Function ToIdList(ByVal ids As String) As String
@@ -273,7 +270,6 @@ Public Class ClsPromotion
                 Next
             End If
             objDB.sqlExecute("Delete From PromotionShopLink Where pricegroupid=" & PromoID.ToString, objCnn)
-            Dim El As String = ""
             For i = 0 To SelColList.Items.Count - 1
                 objDB.sqlExecute("Insert Into PromotionShopLink (PriceGroupID,ShopID) values (" + PromoID.ToString + "," + ToId(CStr(SelColList.Items(i).Value)) + ")", objCnn)
             Next
@@ -282,26 +278,24 @@ Public Class ClsPromotion
     End Function
 
     Public Shared Function PromoShopLink(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByRef ColData As DataTable, ByRef SelColData As DataTable, ByVal PromoID As Integer, ByVal ShopTypeID As Integer) As String
-        If True Then
-            Dim El As String = ""
-            Dim Sql As String = ""
-            Dim LinkData As DataTable = objDB.List("select * from ProductLevel a, PromotionShopLink b where a.ProductLevelID=b.ShopID AND a.Deleted=0 AND a.IsShop=1 AND a.ProductLevelID > 1 AND b.PriceGroupID=" & PromoID.ToString, objCnn)
-            For i = 0 To LinkData.Rows.Count - 1
-                El = El & "," & LinkData.Rows(i)("ProductLevelID").ToString
-            Next
-            If Not El = "" Then
-                El = "0" & El
-            Else
-                El = "0"
-            End If
-            If ShopTypeID > 0 Then
-                Sql = Sql & " AND ShopTypeID=" & ShopTypeID.ToString
-            End If
-            Dim SelOrderStr As String = "select ProductLevelID,ProductLevelName,concat(ProductLevelCode ,':' , ProductLevelName) As ShopName from ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1 AND ProductLevelID IN (" & El & ") Order by ProductLevelCode"
-            SelColData = objDB.List(SelOrderStr, objCnn)
-            Dim OrderStr As String = "select ProductLevelID,ProductLevelName,concat(ProductLevelCode ,':' , ProductLevelName) As ShopName from ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1 AND ProductLevelID NOT IN (" & El & ")" & Sql & " Order by ProductLevelCode"
-            ColData = objDB.List(OrderStr, objCnn)
+        Dim El As String = ""
+        Dim Sql As String = ""
+        Dim LinkData As DataTable = objDB.List("select * from ProductLevel a, PromotionShopLink b where a.ProductLevelID=b.ShopID AND a.Deleted=0 AND a.IsShop=1 AND a.ProductLevelID > 1 AND b.PriceGroupID=" & PromoID.ToString, objCnn)
+        For i = 0 To LinkData.Rows.Count - 1
+            El = El & "," & LinkData.Rows(i)("ProductLevelID").ToString
+        Next
+        If Not El = "" Then
+            El = "0" & El
+        Else
+            El = "0"
         End If
+        If ShopTypeID > 0 Then
+            Sql = Sql & " AND ShopTypeID=" & ShopTypeID.ToString
+        End If
+        Dim SelOrderStr As String = "select ProductLevelID,ProductLevelName,concat(ProductLevelCode ,':' , ProductLevelName) As ShopName from ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1 AND ProductLevelID IN (" & El & ") Order by ProductLevelCode"
+        SelColData = objDB.List(SelOrderStr, objCnn)
+        Dim OrderStr As String = "select ProductLevelID,ProductLevelName,concat(ProductLevelCode ,':' , ProductLevelName) As ShopName from ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1 AND ProductLevelID NOT IN (" & El & ")" & Sql & " Order by ProductLevelCode"
+        ColData = objDB.List(OrderStr, objCnn)
         Return "Ok"
     End Function
 #End Region
@@ -437,7 +431,6 @@ Public Class ClsPromotion
         sqlStr = "INSERT INTO PromotionLevels(PromotionLevelID,PriceGroupID,PromotionLevelStart,PromotionLevelEnd,SubPriceGroupID,AppliedOnlyInCurrentLevel)VALUES(" & MaxID & "," & PriceGroupID & "," & PromotionLevelStart & "," & PromotionLevelEnd & "," & SubPriceGroupID & "," & Applied & ")"
         objDB.sqlExecute(sqlStr, objCnn, dbTran)
         Dim TempPromotion As New DataTable
-        Dim TempShop As New DataTable
         TempPromotion = objDB.List("Select * From PromotionShopLink where Pricegroupid=" & PriceGroupID, objCnn, dbTran)
         If TempPromotion.Rows.Count > 0 Then
             For i = 0 To tb.Rows.Count - 1
@@ -601,19 +594,14 @@ Public Class ClsPromotion
             If Not NewOrder = -1 Or NewOrder < (MaxOrder.Rows(0).Item("MaxOrder") + 3) Then
                 Dim sqlStr As String = "UPDATE " & TableName & " SET " & FieldOrderName & "=" & NewOrder.ToString & " WHERE " & FieldIDName & "=" & IDValue.ToString
                 objDB.sqlExecute(sqlStr, objCnn)
-                Dim Chk As String
                 GetTBOrder = objDB.List("SELECT " & FieldOrderName & "," & FieldIDName & " FROM " & TableName & " Order By " & FieldOrderName, objCnn)
-                Chk += "<br>" & sqlStr & "<br>"
                 Dim k As Integer = 2
                 For t = 0 To GetTBOrder.Rows.Count - 1
                     sqlStr = "UPDATE " & TableName & " SET " & FieldOrderName & "=" & k.ToString & " WHERE " & FieldIDName & "=" & GetTBOrder.Rows(t).Item(FieldIDName).ToString
                     objDB.sqlExecute(sqlStr, objCnn)
-                    Chk += "<br>" & sqlStr
                     k = k + 2
                 Next
             End If
-        Else
-            Dim Chk As String = "NoData"
         End If
         Return True
     End Function
@@ -632,8 +620,6 @@ Public Class ClsPromotion
                 objDB.sqlExecute(sqlStr, objCnn)
                 NewOrder = NewOrder + 2
             Next
-        Else
-            Dim Chk As String = "NoData"
         End If
         Return True
     End Function
@@ -714,8 +700,6 @@ Public Class ClsPromotion
                 Return "Selected voucher promotion already exists"
             End If
         ElseIf TypeID = 1 Or TypeID = 2 Then
-            Dim tbchk As DataTable
-            tbchk = objDB.List("SELECT * From DiscountButton WHERE CouponHeader='" & Replace(ItemValue, "'", "''") & "'", objCnn)
             If IsNumeric(ItemValue) Then
                 If TypeID = 1 And (CDbl(ItemValue) > 100 Or CDbl(ItemValue) <= 0) Then
                     Return "Percent discount value must be the number between 0 and 100"
