@@ -278,23 +278,23 @@ Public Class ClsPromotion
     End Function
 
     Public Shared Function PromoShopLink(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByRef ColData As DataTable, ByRef SelColData As DataTable, ByVal PromoID As Integer, ByVal ShopTypeID As Integer) As String
-        Dim El As String = ""
+        Dim LinkedShopIDs As String = ""
         Dim Sql As String = ""
         Dim LinkData As DataTable = objDB.List("select * from ProductLevel a, PromotionShopLink b where a.ProductLevelID=b.ShopID AND a.Deleted=0 AND a.IsShop=1 AND a.ProductLevelID > 1 AND b.PriceGroupID=" & PromoID.ToString, objCnn)
         For i = 0 To LinkData.Rows.Count - 1
-            El = El & "," & LinkData.Rows(i)("ProductLevelID").ToString
+            LinkedShopIDs = LinkedShopIDs & "," & LinkData.Rows(i)("ProductLevelID").ToString
         Next
-        If Not El = "" Then
-            El = "0" & El
+        If Not LinkedShopIDs = "" Then
+            LinkedShopIDs = "0" & LinkedShopIDs
         Else
-            El = "0"
+            LinkedShopIDs = "0"
         End If
         If ShopTypeID > 0 Then
             Sql = Sql & " AND ShopTypeID=" & ShopTypeID.ToString
         End If
-        Dim SelOrderStr As String = "select ProductLevelID,ProductLevelName,concat(ProductLevelCode ,':' , ProductLevelName) As ShopName from ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1 AND ProductLevelID IN (" & El & ") Order by ProductLevelCode"
+        Dim SelOrderStr As String = "select ProductLevelID,ProductLevelName,concat(ProductLevelCode ,':' , ProductLevelName) As ShopName from ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1 AND ProductLevelID IN (" & LinkedShopIDs & ") Order by ProductLevelCode"
         SelColData = objDB.List(SelOrderStr, objCnn)
-        Dim OrderStr As String = "select ProductLevelID,ProductLevelName,concat(ProductLevelCode ,':' , ProductLevelName) As ShopName from ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1 AND ProductLevelID NOT IN (" & El & ")" & Sql & " Order by ProductLevelCode"
+        Dim OrderStr As String = "select ProductLevelID,ProductLevelName,concat(ProductLevelCode ,':' , ProductLevelName) As ShopName from ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1 AND ProductLevelID NOT IN (" & LinkedShopIDs & ")" & Sql & " Order by ProductLevelCode"
         ColData = objDB.List(OrderStr, objCnn)
         Return "Ok"
     End Function
