@@ -1,9 +1,9 @@
-' Jobs 10 and 11: barcodes and product subclass codes read from an Excel sheet.
+' Barcodes and product subclass codes read from an Excel sheet.
 Public Class ExcelLookupTests
     Inherits DbTest
 
     <Fact>
-    Public Sub Job10_BarcodesNotInSystem()
+    Public Sub BarcodesNotInSystem()
         Sql("INSERT INTO products(ProductID,ProductSubClassCode) VALUES(1,'SC1')")
         Sql("INSERT INTO productbarcode(ProductBarcode,ProductID) VALUES('111',1)")
         ClsPromotion.CreateTemptable(Cnn, DB)
@@ -26,7 +26,7 @@ Public Class ExcelLookupTests
     End Sub
 
     <Fact>
-    Public Sub Job11_SubclassCodesNotInSystem()
+    Public Sub SubclassCodesNotInSystem()
         Sql("INSERT INTO productsubclass(ProductSubClassCode) VALUES('SC1')")
         ClsPromotion.CreateTemptableProductSubClass(Cnn, DB)
         ClsPromotion.CreateTemptableProductSubClass(Cnn, DB)

@@ -1,9 +1,9 @@
-' Jobs 1 to 4: promotions, their lists, discount rules and levels.
+' Promotions, their lists, discount rules and levels.
 Public Class PromotionTests
     Inherits DbTest
 
     <Fact>
-    Public Sub Job1_KeepPromotion()
+    Public Sub KeepPromotion()
         Assert.True(ClsPromotion.InsertPromotion(Cnn, DB, "Sale 'A'", "05/01/2026", "31/12/2099", "09:30", "18:00", "1,3", "15", 0, 1, 0, 7, 1))
         Dim id = ClsPromotion.GetMaxPriceGroupID(Cnn, DB)
         Dim row = ClsPromotion.GetPromotionPriceGroupForEdit(Cnn, DB, id).Rows(0)
@@ -37,7 +37,7 @@ Public Class PromotionTests
     End Sub
 
     <Fact>
-    Public Sub Job2_InsertedPromotionIsListed()
+    Public Sub InsertedPromotionIsListed()
         NewPromotion("Listed", Day(10), 1)
         Dim row = ClsPromotion.GetPromotionPriceGroup(Cnn, DB, -1).Rows(0)
         Assert.Equal("Listed", CStr(row("PromotionPriceName")))
@@ -62,7 +62,7 @@ Public Class PromotionTests
     End Sub
 
     <Fact>
-    Public Sub Job3_DiscountRuleAndLinkInTransaction()
+    Public Sub DiscountRuleAndLinkInTransaction()
         Dim id = NewPromotion("Rule", "", 1)
         Using tr = Cnn.BeginTransaction()
             ClsPromotion.UpdatePromotionPriceGroup(Cnn, DB, tr, id, 2, 10, 0, 500, 8, 1, 1, 2, 0, 3, 0, 1, 4)
@@ -82,7 +82,7 @@ Public Class PromotionTests
     End Sub
 
     <Fact>
-    Public Sub Job4_LevelTakesOverShops()
+    Public Sub LevelTakesOverShops()
         Dim id = NewPromotion("Main", "", 1)
         Sql("INSERT INTO promotionshoplink(PriceGroupID,ShopID) VALUES(@p0,5),(@p0,6)", id)
         Using tr = Cnn.BeginTransaction()

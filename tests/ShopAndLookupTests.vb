@@ -1,4 +1,4 @@
-' Jobs 5 to 7: a promotion's shops, its product-group discounts, and the member and staff look-ups.
+' A promotion's shops, its product-group discounts, and the member and staff look-ups.
 Public Class ShopAndLookupTests
     Inherits DbTest
 
@@ -8,7 +8,7 @@ Public Class ShopAndLookupTests
     End Function
 
     <Fact>
-    Public Sub Job5_ChooseShops()
+    Public Sub ChooseShops()
         Sql("INSERT INTO shoptype(ShopTypeID,ShopTypeName,ShopTypeOrdering) VALUES(0,'None',0),(1,'Mall',2),(2,'Street',1)")
         Sql("INSERT INTO productlevel(ProductLevelID,ProductLevelCode,ProductLevelName,ShopTypeID,IsShop) VALUES(1,'HQ','Head',1,1),(2,'S2','Two',1,1),(3,'S3','Three',2,1),(4,'S4','Four',1,1),(5,'S5','Five',1,1)")
         Assert.Equal("2,1", Col(ClsPromotion.GetShopType(Cnn, DB), "ShopTypeID"))
@@ -33,7 +33,7 @@ Public Class ShopAndLookupTests
     End Sub
 
     <Fact>
-    Public Sub Job6_ProductGroupDiscount()
+    Public Sub ProductGroupDiscount()
         Dim id = NewPromotion("Groups", "", 1)
         Assert.False(ClsPromotion.CheckInsertPromotionDiscountProductGroupSetting(Cnn, DB, "C1", "M1", "D1", "SD1", "2026", "S", "SC1", id, 1))
         ClsPromotion.InsertPromotionDiscountProductGroupSetting(Cnn, DB, id, 1, "C1", "M1", "D1", "SD1", "2026", "S", "SC1", 0, 10, 1)
@@ -56,7 +56,7 @@ Public Class ShopAndLookupTests
     End Sub
 
     <Fact>
-    Public Sub Job7_MemberAndStaffLookups()
+    Public Sub MemberAndStaffLookups()
         Sql("INSERT INTO promotiondiscounttype(TypeID,TypeName) VALUES(1,'a'),(2,'b'),(3,'c'),(4,'d'),(5,'e'),(6,'f')")
         Sql("INSERT INTO membergroup(MemberGroupID,MemberGroupName,Deleted) VALUES(1,'Gold',0),(2,'Old',1)")
         Sql("INSERT INTO staffrole(StaffRoleID,StaffRoleName,Deleted) VALUES(1,'Cashier',0),(2,'Gone',1)")

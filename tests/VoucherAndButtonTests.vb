@@ -1,9 +1,9 @@
-' Jobs 8 and 9: vouchers and coupons, and the till's discount buttons.
+' Vouchers and coupons, and the till's discount buttons.
 Public Class VoucherAndButtonTests
     Inherits DbTest
 
     <Fact>
-    Public Sub Job8_KeepVoucher()
+    Public Sub KeepVoucher()
         ClsPromotion.InsertVoucher(Cnn, DB, "Gift", "GV", 100, Day(30), 7, 1, 0, 1, 6)
         ClsPromotion.UpdateVoucher(Cnn, DB, 1, "Gift 2", "GV2", 50, "", 7, 2, 1, 1, 8)
         Dim row = ClsPromotion.GetVoucherCoupon(Cnn, DB, 1, 1).Rows(0)
@@ -33,7 +33,7 @@ Public Class VoucherAndButtonTests
     End Sub
 
     <Fact>
-    Public Sub Job9_DiscountButtons()
+    Public Sub DiscountButtons()
         Assert.Equal("Success", ClsPromotion.AddDiscountButton(Cnn, DB, 1, "10", "", "Ten"))
         Assert.Equal("Success", ClsPromotion.AddDiscountButton(Cnn, DB, 2, "50", "", "Fifty"))
         Assert.Equal("Success", ClsPromotion.AddDiscountButton(Cnn, DB, 3, "M001", "", ""))
